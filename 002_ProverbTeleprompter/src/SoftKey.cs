@@ -2522,10 +2522,10 @@ namespace ProverbTeleprompter
             byte[] JustOutBuf = new byte[MAX_DECLEN];
 
             Int32 Srclen = lstrlenA(InString) + 1;
-            // Srclen counts the terminating zero. Examples: "hello" is 6 bytes, so (0 + 1) * 97 +
-            // 6 = 103 bytes, or 206 hex digits. 200 bytes give 2 * 97 + 200 = 394, matching
-            // packets of 225 and 169.
-            Int32 OutLen = (Srclen / MAX_ENCLEN + 1) * SM2_ADDBYTE + Srclen;
+            // Srclen counts the terminating zero; each packet of up to 128 bytes gains 97. Examples:
+            // "hello" is 6 bytes, one packet, so 97 + 6 = 103 bytes, or 206 hex digits. 200 bytes
+            // give 2 * 97 + 200 = 394, matching packets of 225 and 169; 128 bytes give 225.
+            Int32 OutLen = ((Srclen + MAX_ENCLEN - 1) / MAX_ENCLEN) * SM2_ADDBYTE + Srclen;
 
             byte[] InBuf = new byte[OutLen];
             // Here OutBuf holds the plaintext and InBuf the ciphertext, the reverse of
@@ -2577,10 +2577,10 @@ namespace ProverbTeleprompter
             byte[] JustOutBuf = new byte[MAX_DECLEN];
 
             Int32 Srclen = lstrlenA(InString) / 2;
-            // Inverse of SM2_EncString's length rule: 394 bytes (788 hex digits) give 394 - (1 +
-            // 1) * 97 = 200, and 103 give 6. The text ends at the first zero byte, which is the
-            // terminator SM2_EncString included.
-            Int32 OutLen = Srclen - ((Srclen / MAX_DECLEN + 1) * SM2_ADDBYTE);
+            // Inverse of SM2_EncString's length rule, one 97 for each packet of up to 225 bytes: 394
+            // bytes (788 hex digits) give 394 - 2 * 97 = 200, 225 give 128, and 103 give 6. The text
+            // ends at the first zero byte, which is the terminator SM2_EncString included.
+            Int32 OutLen = Srclen - ((Srclen + MAX_DECLEN - 1) / MAX_DECLEN) * SM2_ADDBYTE;
 
             byte[] InBuf = new byte[Srclen];
             byte[] OutBuf = new byte[OutLen];

@@ -178,6 +178,12 @@ namespace ProverbTeleprompter
             Assert.Equal(0, key.SM2_DecString(hex, ref decoded, Pin, ""));
             Assert.Equal(text, decoded);
             Assert.Equal(SoftKey.FAILPINPWD, key.SM2_DecString(hex, ref decoded, "654321", ""));
+
+            string full = new string('x', SoftKey.MAX_ENCLEN - 1);
+            Assert.Equal(0, key.SM2_EncString(full, ref hex, ""));
+            Assert.Equal(2 * SoftKey.MAX_DECLEN, hex.Length);
+            Assert.Equal(0, key.SM2_DecString(hex, ref decoded, Pin, ""));
+            Assert.Equal(full, decoded);
         }
 
         [Fact]
