@@ -62,7 +62,7 @@ Public Enum Usages_GenericDesktopControls As Integer
     <UsageTypeAttribute([UsageTypes].DynamicValue)>
     Rz = &H35
 
-    <UsageTypeAttribute([UsageTypes].DynamicFlag)>
+    <UsageTypeAttribute([UsageTypes].DynamicValue)>
     Slider = &H36
 
     <UsageTypeAttribute([UsageTypes].DynamicValue)>

@@ -83,15 +83,14 @@ Public Enum Usages_KeyboardKeypad
     <UsageType(UsageTypes.Selector)>
     P
 
-    ''' <remarks>
-    ''' The value 20 (letter q) was intentionally not included here to avoid confusion.
-    ''' </remarks>
+    <UsageType(UsageTypes.Selector)>
+    Q
+
     <UsageType(UsageTypes.Selector)>
     R = 21
 
     ''' <summary>
-    ''' R is pinned to 21, so no member has the value 20. A code of 20 still converts to this type
-    ''' but has no name, and ToString gives its digits. S follows at 22.
+    ''' R is pinned to 21, right after Q at 20. S follows at 22.
     ''' </summary>
     <UsageType(UsageTypes.Selector)>
     S

@@ -13,6 +13,7 @@ Public Class UsagesTests
         Assert.Equal("TipSwitch", CType(&H42, Usages_Digitizer).ToString())
         Assert.Equal("BatteryStrength", CType(&H20, Usages_GenericDeviceControls).ToString())
         Assert.Equal("A", CType(4, Usages_KeyboardKeypad).ToString())
+        Assert.Equal("Q", CType(20, Usages_KeyboardKeypad).ToString())
         Assert.Equal("R", CType(21, Usages_KeyboardKeypad).ToString())
         Assert.Equal("D0", CType(39, Usages_KeyboardKeypad).ToString())
         Assert.Equal("LeftControl", CType(224, Usages_KeyboardKeypad).ToString())
@@ -24,8 +25,6 @@ Public Class UsagesTests
 
     <Fact>
     Public Sub CodesWithNoMemberStayUnnamed()
-        Assert.Equal("20", CType(20, Usages_KeyboardKeypad).ToString())
-        Assert.False([Enum].IsDefined(GetType(Usages_KeyboardKeypad), 20))
         Assert.Equal("148", CType(&H94, Usages_GenericDesktopControls).ToString())
         Assert.False([Enum].IsDefined(GetType(Usages_GenericDesktopControls), &H94))
     End Sub
@@ -33,6 +32,7 @@ Public Class UsagesTests
     <Fact>
     Public Sub TagsGiveEachMembersKinds()
         Assert.Equal(UsageTypes.Selector, TagOf(Usages_KeyboardKeypad.A).Types)
+        Assert.Equal(UsageTypes.DynamicValue, TagOf(Usages_GenericDesktopControls.Slider).Types)
 
         Dim feature = TagOf(Usages_GenericDesktopControls.FeatureNotification).Types
         Assert.True(feature.HasFlag(UsageTypes.DynamicValue))
