@@ -93,9 +93,10 @@ static int decrypt(const unsigned char *cipher, int cipher_length, unsigned char
     return 1;
 }
 
+/* The PIN is a 16-byte field: a shorter PIN is padded with zeros, and all 16 bytes count. */
 static int pin_matches(const unsigned char *given)
 {
-    return strncmp((const char *)given, pin, 16) == 0;
+    return memcmp(given, pin, 16) == 0;
 }
 
 static int password_matches(const unsigned char *given, int password_address)

@@ -1047,6 +1047,7 @@ namespace ProverbTeleprompter
             address += jj;
             if (nlen > 0)
             {
+                // A fallback here starts over at the first address, where indata[0] belongs.
                 for (j = 0; j < nlen / bl; j++)
                 {
                     volatile_geter = Y_Write(indata, address + j * bl, bl, password, Path, jj + bl * j);
@@ -1054,7 +1055,7 @@ namespace ProverbTeleprompter
                     {
                         ReleaseSemaphore(ex_sim, 1, 0);
                         CloseHandle(ex_sim);
-                        return sub_YWriteEx(indata, address, nlen, HKey, LKey, Path);
+                        return sub_YWriteEx(indata, address - jj, nlen + jj, HKey, LKey, Path);
                     }
                 }
                 if (nlen - bl * j > 0)
@@ -1064,7 +1065,7 @@ namespace ProverbTeleprompter
                     {
                         ReleaseSemaphore(ex_sim, 1, 0);
                         CloseHandle(ex_sim);
-                        return sub_YWriteEx(indata, address, nlen, HKey, LKey, Path);
+                        return sub_YWriteEx(indata, address - jj, nlen + jj, HKey, LKey, Path);
                     }
                 }
             }
@@ -2054,10 +2055,10 @@ namespace ProverbTeleprompter
 
             array_in[1] = SET_PIN;//0x36
             byte[] oldd = new byte[16];
-            CopyStringToByte(oldd, old_pin, PIN_LEN);
+            CopyStringToByte(oldd, old_pin, Math.Min(lstrlenA(old_pin), PIN_LEN));
 
             byte[] newd = new byte[16];
-            CopyStringToByte(newd, new_pin, PIN_LEN);
+            CopyStringToByte(newd, new_pin, Math.Min(lstrlenA(new_pin), PIN_LEN));
             for (i = 0; i < PIN_LEN; i++)
             {
                 array_in[2 + i] = oldd[i];
@@ -2137,7 +2138,7 @@ namespace ProverbTeleprompter
 
             array_in[1] = MYDEC;//0x35
             byte[] newd = new byte[16];
-            CopyStringToByte(newd, pin, PIN_LEN);
+            CopyStringToByte(newd, pin, Math.Min(lstrlenA(pin), PIN_LEN));
             for (i = 0; i < PIN_LEN; i++)
             {
                 array_in[2 + i] = newd[i];
@@ -2186,7 +2187,7 @@ namespace ProverbTeleprompter
             array_in[1] = YTSIGN;//0x51
 
             byte[] newd = new byte[16];
-            CopyStringToByte(newd, pin, PIN_LEN);
+            CopyStringToByte(newd, pin, Math.Min(lstrlenA(pin), PIN_LEN));
             for (i = 0; i < PIN_LEN; i++)
             {
                 array_in[2 + i] = newd[i];
@@ -2234,7 +2235,7 @@ namespace ProverbTeleprompter
             array_in[1] = YTSIGN_2;//0x53
 
             byte[] newd = new byte[16];
-            CopyStringToByte(newd, pin, PIN_LEN);
+            CopyStringToByte(newd, pin, Math.Min(lstrlenA(pin), PIN_LEN));
             for (i = 0; i < PIN_LEN; i++)
             {
                 array_in[2 + i] = newd[i];
@@ -2359,7 +2360,7 @@ namespace ProverbTeleprompter
             HexStringToByteArray(PriKey, ref Pri);
             HexStringToByteArray(PubKeyX, ref PubX);
             HexStringToByteArray(PubKeyY, ref PubY);
-            CopyStringToByte(buff, SM2_UserName, SM2_USENAME_LEN);
+            CopyStringToByte(buff, SM2_UserName, Math.Min(lstrlenA(SM2_UserName), SM2_USENAME_LEN));
 
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 

@@ -189,14 +189,20 @@ namespace ProverbTeleprompter
         [Fact]
         public void PinChangesOnlyWithTheRightOldPin()
         {
+            string hex = "", decoded = "";
+            Assert.Equal(0, key.SM2_EncString("Wisdom", ref hex, ""));
             try
             {
                 Assert.Equal(0, key.YtSetPin(Pin, "246810", ""));
                 Assert.Equal(SoftKey.FAILPINPWD, key.YtSetPin(Pin, "999999", ""));
+                Assert.Equal(0, key.YtSetPin("246810", "7", ""));
+                Assert.Equal(0, key.SM2_DecString(hex, ref decoded, "7", ""));
+                Assert.Equal("Wisdom", decoded);
             }
             finally
             {
                 key.YtSetPin("246810", Pin, "");
+                key.YtSetPin("7", Pin, "");
             }
             Assert.Equal(0, key.YtSetPin(Pin, Pin, ""));
         }
