@@ -949,33 +949,33 @@ namespace ProverbTeleprompter
         /// </summary>
         public Int32 NT_GetIDVersion(ref short Version, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = GetIDVersion(ref Version, Path);
+            ret = GetIDVersion(ref Version, Path);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         /// <summary>
         /// 获取ID
         /// </summary>
         public Int32 GetID(ref Int32 ID_1, ref Int32 ID_2, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = NT_GetID(ref ID_1, ref ID_2, Path);
+            ret = NT_GetID(ref ID_1, ref ID_2, Path);
 
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         public Int32 YWriteEx(byte[] indata, Int32 address, Int32 nlen, string HKey, string LKey, string Path)
         {
-            Int32 volatile_geter = 0;
+            Int32 ret = 0;
 
             IntPtr ex_sim;
             byte[] password = new byte[8];
@@ -993,10 +993,10 @@ namespace ProverbTeleprompter
             // report. Example: a 73-byte report gives 68, which is under 100, so 16, leaving 8
             // data bytes per write. A 256-byte report gives 251, leaving 243. GetTrashBufLen opens
             // and closes the device itself, before the semaphore is taken.
-            volatile_geter = GetTrashBufLen(Path, ref bl);
+            ret = GetTrashBufLen(Path, ref bl);
             if (bl < 100) bl = PIN_LEN;
             bl -= 8;
-            if (volatile_geter != 0) return volatile_geter;
+            if (ret != 0) return ret;
 
 
             myconvert(HKey, LKey, password);
@@ -1021,8 +1021,8 @@ namespace ProverbTeleprompter
                 // address is already aligned and at least one whole chunk remains.
                 for (j = 0; j < jj / bl; j++)
                 {
-                    volatile_geter = Y_Write(indata, address + j * bl, bl, password, Path, bl * j);
-                    if (volatile_geter != 0)
+                    ret = Y_Write(indata, address + j * bl, bl, password, Path, bl * j);
+                    if (ret != 0)
                     {
                         // The semaphore is released before the fallback because sub_YWriteEx goes
                         // through YWrite. YWrite waits on the same one-slot semaphore for every
@@ -1034,8 +1034,8 @@ namespace ProverbTeleprompter
                 }
                 if (jj - bl * j > 0)
                 {
-                    volatile_geter = Y_Write(indata, address + j * bl, jj - j * bl, password, Path, bl * j);
-                    if (volatile_geter != 0)
+                    ret = Y_Write(indata, address + j * bl, jj - j * bl, password, Path, bl * j);
+                    if (ret != 0)
                     {
                         ReleaseSemaphore(ex_sim, 1, 0);
                         CloseHandle(ex_sim);
@@ -1050,8 +1050,8 @@ namespace ProverbTeleprompter
                 // A fallback here starts over at the first address, where indata[0] belongs.
                 for (j = 0; j < nlen / bl; j++)
                 {
-                    volatile_geter = Y_Write(indata, address + j * bl, bl, password, Path, jj + bl * j);
-                    if (volatile_geter != 0)
+                    ret = Y_Write(indata, address + j * bl, bl, password, Path, jj + bl * j);
+                    if (ret != 0)
                     {
                         ReleaseSemaphore(ex_sim, 1, 0);
                         CloseHandle(ex_sim);
@@ -1060,8 +1060,8 @@ namespace ProverbTeleprompter
                 }
                 if (nlen - bl * j > 0)
                 {
-                    volatile_geter = Y_Write(indata, address + j * bl, nlen - j * bl, password, Path, jj + bl * j);
-                    if (volatile_geter != 0)
+                    ret = Y_Write(indata, address + j * bl, nlen - j * bl, password, Path, jj + bl * j);
+                    if (ret != 0)
                     {
                         ReleaseSemaphore(ex_sim, 1, 0);
                         CloseHandle(ex_sim);
@@ -1071,13 +1071,13 @@ namespace ProverbTeleprompter
             }
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
 
         }
 
         public Int32 YReadEx(byte[] OutData, short address, short nlen, string HKey, string LKey, string Path)
         {
-            Int32 volatile_geter = 0;
+            Int32 ret = 0;
 
             IntPtr ex_sim;
             byte[] password = new byte[8];
@@ -1090,10 +1090,10 @@ namespace ProverbTeleprompter
             // Reads use the full bl with no 8-byte deduction, because the password travels in the
             // request and the reply carries only status plus data. Unlike the write path there is
             // no alignment stretch.
-            volatile_geter = GetTrashBufLen(Path, ref bl);
+            ret = GetTrashBufLen(Path, ref bl);
             if (bl < 100) bl = PIN_LEN;
 
-            if (volatile_geter != 0) return volatile_geter;
+            if (ret != 0) return ret;
             myconvert(HKey, LKey, password);
 
             ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
@@ -1104,8 +1104,8 @@ namespace ProverbTeleprompter
             // 42. They land at OutData offsets 0, 16 and 32.
             for (j = 0; j < nlen / bl; j++)
             {
-                volatile_geter = Y_Read(OutData, address + j * bl, bl, password, Path, j * bl);
-                if (volatile_geter != 0)
+                ret = Y_Read(OutData, address + j * bl, bl, password, Path, j * bl);
+                if (ret != 0)
                 {
                     ReleaseSemaphore(ex_sim, 1, 0);
                     CloseHandle(ex_sim);
@@ -1114,8 +1114,8 @@ namespace ProverbTeleprompter
             }
             if (nlen - bl * j > 0)
             {
-                volatile_geter = Y_Read(OutData, address + j * bl, nlen - (bl * j), password, Path, bl * j);
-                if (volatile_geter != 0)
+                ret = Y_Read(OutData, address + j * bl, nlen - (bl * j), password, Path, bl * j);
+                if (ret != 0)
                 {
                     ReleaseSemaphore(ex_sim, 1, 0);
                     CloseHandle(ex_sim);
@@ -1124,7 +1124,7 @@ namespace ProverbTeleprompter
             }
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
 
         }
 
@@ -1133,14 +1133,14 @@ namespace ProverbTeleprompter
         /// </summary>
         public Int32 FindPort(Int32 start, ref string OutPath)
         {
-            Int32 volatile_geter;
+            Int32 ret;
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = NT_FindPort(start, ref OutPath);
+            ret = NT_FindPort(start, ref OutPath);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         private string AddZero(string InKey)
         {
@@ -1177,7 +1177,7 @@ namespace ProverbTeleprompter
 
         public Int32 YRead(ref byte indata, Int32 address, string HKey, string LKey, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
             byte[] password = new byte[8];
             IntPtr ex_sim;
             if ((address > 495) || (address < 0)) return -81;
@@ -1188,15 +1188,15 @@ namespace ProverbTeleprompter
 
             ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = sub_YRead(ref indata, address, password, Path);
+            ret = sub_YRead(ref indata, address, password, Path);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
 
-            return volatile_geter;
+            return ret;
         }
         private Int32 sub_YRead(ref byte OutData, Int32 address, byte[] password, string Path)
         {
-            Int32 volatile_geter, i;
+            Int32 i;
 
             byte[] array_in = new byte[25];
             byte[] array_out = new byte[25];
@@ -1249,7 +1249,7 @@ namespace ProverbTeleprompter
         }
         public Int32 YWrite(byte indata, Int32 address, string HKey, string LKey, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
             byte[] password = new byte[8];
             IntPtr ex_sim;
             if ((address > 495) || (address < 0)) return -81;
@@ -1259,15 +1259,15 @@ namespace ProverbTeleprompter
             ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = sub_YWrite(indata, address, password, Path);
+            ret = sub_YWrite(indata, address, password, Path);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
 
-            return volatile_geter;
+            return ret;
         }
         private Int32 sub_YWrite(byte indata, Int32 address, byte[] password, string Path)
         {
-            Int32 volatile_geter, i;
+            Int32 i;
 
             byte[] array_in = new byte[25];
             byte[] array_out = new byte[25];
@@ -1316,7 +1316,7 @@ namespace ProverbTeleprompter
         }
         public Int32 SetReadPassword(string W_HKey, string W_LKey, string new_HKey, string new_LKey, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
 
 
             IntPtr ex_sim;
@@ -1332,14 +1332,14 @@ namespace ProverbTeleprompter
             ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = Y_Write(data, address, 8, password, Path, 0);
+            ret = Y_Write(data, address, 8, password, Path, 0);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         public Int32 SetWritePassword(string W_HKey, string W_LKey, string new_HKey, string new_LKey, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
             IntPtr ex_sim;
             byte[] password = new byte[8];
             byte[] data = new byte[8];
@@ -1351,10 +1351,10 @@ namespace ProverbTeleprompter
 
             WaitForSingleObject(ex_sim, INFINITE);
 
-            volatile_geter = Y_Write(data, address, 8, password, Path, 0);
+            ret = Y_Write(data, address, 8, password, Path, 0);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
 
         /// <summary>
@@ -1364,7 +1364,7 @@ namespace ProverbTeleprompter
         /// <param name="address">地址</param>
         public Int32 YWriteString(string InString, Int32 address, string HKey, string LKey, string Path)
         {
-            Int32 volatile_geter = 0;
+            Int32 ret = 0;
 
             byte[] password = new byte[8];
             IntPtr ex_sim;
@@ -1374,10 +1374,10 @@ namespace ProverbTeleprompter
 
             if (address < 0) return -81;
 
-            volatile_geter = GetTrashBufLen(Path, ref bl);
+            ret = GetTrashBufLen(Path, ref bl);
             if (bl < 100) bl = PIN_LEN;
             bl -= 8;
-            if (volatile_geter != 0) return volatile_geter;
+            if (ret != 0) return ret;
 
             myconvert(HKey, LKey, password);
 
@@ -1401,8 +1401,8 @@ namespace ProverbTeleprompter
             {
                 for (j = 0; j < jj / bl; j++)
                 {
-                    volatile_geter = Y_Write(str, address + j * bl, bl, password, Path, j * bl);
-                    if (volatile_geter != 0)
+                    ret = Y_Write(str, address + j * bl, bl, password, Path, j * bl);
+                    if (ret != 0)
                     {
                         ReleaseSemaphore(ex_sim, 1, 0);
                         CloseHandle(ex_sim);
@@ -1415,8 +1415,8 @@ namespace ProverbTeleprompter
                 }
                 if (jj - bl * j > 0)
                 {
-                    volatile_geter = Y_Write(str, address + j * bl, jj - j * bl, password, Path, bl * j);
-                    if (volatile_geter != 0)
+                    ret = Y_Write(str, address + j * bl, jj - j * bl, password, Path, bl * j);
+                    if (ret != 0)
                     {
                         ReleaseSemaphore(ex_sim, 1, 0);
                         CloseHandle(ex_sim);
@@ -1430,28 +1430,28 @@ namespace ProverbTeleprompter
             {
                 for (j = 0; j < nlen / bl; j++)
                 {
-                    volatile_geter = Y_Write(str, address + j * bl, bl, password, Path, jj + bl * j);
-                    if (volatile_geter != 0)
+                    ret = Y_Write(str, address + j * bl, bl, password, Path, jj + bl * j);
+                    if (ret != 0)
                     {
                         ReleaseSemaphore(ex_sim, 1, 0);
                         CloseHandle(ex_sim);
-                        return volatile_geter;
+                        return ret;
                     }
                 }
                 if (nlen - bl * j > 0)
                 {
-                    volatile_geter = Y_Write(str, address + j * bl, nlen - j * bl, password, Path, jj + bl * j);
-                    if (volatile_geter != 0)
+                    ret = Y_Write(str, address + j * bl, nlen - j * bl, password, Path, jj + bl * j);
+                    if (ret != 0)
                     {
                         ReleaseSemaphore(ex_sim, 1, 0);
                         CloseHandle(ex_sim);
-                        return volatile_geter;
+                        return ret;
                     }
                 }
             }
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         /// <summary>
         /// Reads nlen bytes and returns them as an ANSI string that ends at the first zero byte. On
@@ -1460,7 +1460,7 @@ namespace ProverbTeleprompter
         /// </summary>
         public Int32 YReadString(ref string OutString, Int32 address, Int32 nlen, string HKey, string LKey, string Path)
         {
-            Int32 volatile_geter = 0;
+            Int32 ret = 0;
 
             byte[] password = new byte[8];
             IntPtr ex_sim;
@@ -1472,10 +1472,10 @@ namespace ProverbTeleprompter
 
             if (address < 0) return -81;
 
-            volatile_geter = GetTrashBufLen(Path, ref bl);
+            ret = GetTrashBufLen(Path, ref bl);
             if (bl < 100) bl = PIN_LEN;
 
-            if (volatile_geter != 0) return volatile_geter;
+            if (ret != 0) return ret;
 
             int st = address + nlen;
             if (st > 495) return -47;
@@ -1485,8 +1485,8 @@ namespace ProverbTeleprompter
             WaitForSingleObject(ex_sim, INFINITE);
             for (j = 0; j < nlen / bl; j++)
             {
-                volatile_geter = Y_Read(buff, address + j * bl, bl, password, Path, j * bl);
-                if (volatile_geter != 0)
+                ret = Y_Read(buff, address + j * bl, bl, password, Path, j * bl);
+                if (ret != 0)
                 {
                     ReleaseSemaphore(ex_sim, 1, 0);
                     CloseHandle(ex_sim);
@@ -1495,8 +1495,8 @@ namespace ProverbTeleprompter
             }
             if (nlen - bl * j > 0)
             {
-                volatile_geter = Y_Read(buff, address + j * bl, nlen - (bl * j), password, Path, bl * j);
-                if (volatile_geter != 0)
+                ret = Y_Read(buff, address + j * bl, nlen - (bl * j), password, Path, bl * j);
+                if (ret != 0)
                 {
                     ReleaseSemaphore(ex_sim, 1, 0);
                     CloseHandle(ex_sim);
@@ -1513,7 +1513,7 @@ namespace ProverbTeleprompter
             }
             CopyByteToString(tf, buff, nlen);
             OutString = tf.ToString();
-            return volatile_geter;
+            return ret;
         }
         /// <summary>
         /// Key must be 32 hex digits. HexStringToByteArray replaces key with Key.Length / 2 bytes
@@ -1523,35 +1523,35 @@ namespace ProverbTeleprompter
         /// </summary>
         public Int32 SetCal_2(string Key, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
 
             byte[] key = new byte[16];
             byte[] password = new byte[8];
             HexStringToByteArray(Key, ref key);
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = NT_SetCal_2(key, 0, Path, 8);
-            if (volatile_geter != 0)
+            ret = NT_SetCal_2(key, 0, Path, 8);
+            if (ret != 0)
             {
 
             }
             else
-                volatile_geter = NT_SetCal_2(key, 1, Path, 0);
+                ret = NT_SetCal_2(key, 1, Path, 0);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         public Int32 Cal(byte[] InBuf, byte[] outbuf, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
 
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = NT_Cal(InBuf, outbuf, Path, 0);
+            ret = NT_Cal(InBuf, outbuf, Path, 0);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         /// <summary>
         /// Same padding and block rule as StrEnc, but each 8-byte block is encrypted by the key
@@ -1563,7 +1563,7 @@ namespace ProverbTeleprompter
             IntPtr ex_sim;
             Byte[] Src, Dest;
             Int32 i, len, Srclen;
-            Int32 volatile_geter = 0;
+            Int32 ret = 0;
             Srclen = lstrlenA(InString) + 1;
             len = Srclen;
             if (Srclen < 8)
@@ -1580,8 +1580,8 @@ namespace ProverbTeleprompter
 
             for (i = 0; i <= len - 8; i = i + 8)
             {
-                volatile_geter = NT_Cal(Src, Dest, Path, i);
-                if (volatile_geter != 0)
+                ret = NT_Cal(Src, Dest, Path, i);
+                if (ret != 0)
                 {
                     break;
                 }
@@ -1593,19 +1593,19 @@ namespace ProverbTeleprompter
             {
                 OutString = OutString + Dest[i].ToString("X2");
             }
-            return volatile_geter;
+            return ret;
         }
         public Int32 ReSet(string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
             IntPtr ex_sim;
             ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = NT_ReSet(Path);
+            ret = NT_ReSet(Path);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         private Int32 NT_ReSet(string Path)
         {
@@ -1638,14 +1638,14 @@ namespace ProverbTeleprompter
 
         public Int32 NT_GetVersionEx(ref short Version, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = F_GetVersionEx(ref Version, Path);
+            ret = F_GetVersionEx(ref Version, Path);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         private Int32 F_GetVersionEx(ref short Version, string Path)
         {
@@ -1677,13 +1677,13 @@ namespace ProverbTeleprompter
         private Int32 sub_YRead_new(ref string OutString, Int32 Address, Int32 nlen, string HKey, string LKey, string Path)
         {
             Int32 j;
-            Int32 volatile_geter = 0;
+            Int32 ret = 0;
             byte[] buff = new byte[nlen];
 
             for (j = 0; j < nlen; j++)
             {
-                volatile_geter = YRead(ref buff[j], Address + j, HKey, LKey, Path);
-                if (volatile_geter != 0) return volatile_geter;
+                ret = YRead(ref buff[j], Address + j, HKey, LKey, Path);
+                if (ret != 0) return ret;
             }
 
             StringBuilder tf = new StringBuilder("", nlen);
@@ -1693,7 +1693,7 @@ namespace ProverbTeleprompter
             }
             CopyByteToString(tf, buff, nlen);
             OutString = tf.ToString();
-            return volatile_geter;
+            return ret;
         }
 
         /// <summary>
@@ -1703,7 +1703,7 @@ namespace ProverbTeleprompter
         private Int32 sub_YWrite_new(string InString, Int32 Address, string HKey, string LKey, string Path)
         {
             Int32 j;
-            Int32 volatile_geter = 0;
+            Int32 ret = 0;
             byte[] tf;
 
             Int32 len = lstrlenA(InString);
@@ -1713,11 +1713,11 @@ namespace ProverbTeleprompter
 
             for (j = 0; j < len; j++)
             {
-                volatile_geter = YWrite(tf[j], Address + j, HKey, LKey, Path);
-                if (volatile_geter != 0) return volatile_geter;
+                ret = YWrite(tf[j], Address + j, HKey, LKey, Path);
+                if (ret != 0) return ret;
             }
 
-            return volatile_geter;
+            return ret;
         }
         /// <summary>
         /// Byte-by-byte fallback. OutData is filled from index 0 with bytes from Address onward.
@@ -1725,16 +1725,16 @@ namespace ProverbTeleprompter
         private Int32 sub_YReadEx(byte[] OutData, Int32 Address, Int32 nlen, string HKey, string LKey, string Path)
         {
             Int32 j;
-            Int32 volatile_geter = 0;
+            Int32 ret = 0;
 
 
             for (j = 0; j < nlen; j++)
             {
-                volatile_geter = YRead(ref OutData[j], Address + j, HKey, LKey, Path);
-                if (volatile_geter != 0) return volatile_geter;
+                ret = YRead(ref OutData[j], Address + j, HKey, LKey, Path);
+                if (ret != 0) return ret;
             }
 
-            return volatile_geter;
+            return ret;
         }
         /// <summary>
         /// Byte-by-byte fallback that writes indata[0..len) to Address onward, one YWrite per byte.
@@ -1742,27 +1742,27 @@ namespace ProverbTeleprompter
         private Int32 sub_YWriteEx(byte[] indata, Int32 Address, Int32 len, string HKey, string LKey, string Path)
         {
             Int32 j;
-            Int32 volatile_geter = 0;
+            Int32 ret = 0;
 
             for (j = 0; j < len; j++)
             {
-                volatile_geter = YWrite(indata[j], Address + j, HKey, LKey, Path);
-                if (volatile_geter != 0) return volatile_geter;
+                ret = YWrite(indata[j], Address + j, HKey, LKey, Path);
+                if (ret != 0) return ret;
             }
-            return volatile_geter;
+            return ret;
         }
 
         public Int32 SetHidOnly(bool IsHidOnly, string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
 
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = NT_SetHidOnly(IsHidOnly, Path);
+            ret = NT_SetHidOnly(IsHidOnly, Path);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         /// <summary>
         /// Command byte 0x55 followed by a mode byte: 0x00 when IsHidOnly, 0xFF otherwise. Success
@@ -1803,15 +1803,15 @@ namespace ProverbTeleprompter
         }
         public Int32 SetUReadOnly(string Path)
         {
-            Int32 volatile_geter;
+            Int32 ret;
 
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = NT_SetUReadOnly(Path);
+            ret = NT_SetUReadOnly(Path);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
         /// <summary>
         /// Command 0x56 with no payload. Success is a zero first reply byte.
@@ -2621,15 +2621,15 @@ namespace ProverbTeleprompter
 
         public Int32 YtSetPin(string old_pin, string new_pin, string InPath)
         {
-            Int32 volatile_geter;
+            Int32 ret;
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
-            volatile_geter = NT_Set_Pin(old_pin, new_pin, InPath);
+            ret = NT_Set_Pin(old_pin, new_pin, InPath);
 
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return volatile_geter;
+            return ret;
         }
 
         /// <summary>
