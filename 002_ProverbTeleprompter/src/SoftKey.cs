@@ -2515,7 +2515,7 @@ namespace ProverbTeleprompter
         /// </summary>
         public Int32 SM2_EncString(string InString, ref string OutString, string InPath)
         {
-            Int32 ret;
+            Int32 ret = 0;
             Int32 iptr, i;
             Int32 justenlen = 0;
             Int32 justdelen = 0;
@@ -2534,7 +2534,6 @@ namespace ProverbTeleprompter
             byte[] OutBuf = new byte[Srclen];
             CopyStringToByte(OutBuf, InString, Srclen);
 
-            Int32 Count = 0;
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
             WaitForSingleObject(ex_sim, INFINITE);
@@ -2545,12 +2544,12 @@ namespace ProverbTeleprompter
                 {
                     JustInBuf[i] = OutBuf[justenlen + i];
                 }
-                Count = NT_SM2_Enc(JustInBuf, JustOutBuf, (byte)iptr, InPath);
+                ret = NT_SM2_Enc(JustInBuf, JustOutBuf, (byte)iptr, InPath);
                 for (i = 0; i < iptr + SM2_ADDBYTE; i++)
                 {
                     InBuf[justdelen + i] = JustOutBuf[i];
                 }
-                if (Count != 0)
+                if (ret != 0)
                 {
                     break;
                 }
@@ -2562,7 +2561,7 @@ namespace ProverbTeleprompter
             OutString = ByteArrayToHexString(InBuf, OutLen);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
-            return Count;
+            return ret;
         }
 
         /// <summary>
@@ -2570,7 +2569,7 @@ namespace ProverbTeleprompter
         /// </summary>
         public Int32 SM2_DecString(string InString, ref string OutString, string pin, string InPath)
         {
-            Int32 ret;
+            Int32 ret = 0;
             Int32 iptr, i;
             Int32 justenlen = 0;
             Int32 justdelen = 0;
@@ -2585,7 +2584,6 @@ namespace ProverbTeleprompter
 
             byte[] InBuf = new byte[Srclen];
             byte[] OutBuf = new byte[OutLen];
-            Int32 Count = 0;
             HexStringToByteArray(InString, ref InBuf);
 
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
@@ -2598,12 +2596,12 @@ namespace ProverbTeleprompter
                 {
                     JustInBuf[i] = InBuf[justenlen + i];
                 }
-                Count = NT_SM2_Dec(JustInBuf, JustOutBuf, (byte)iptr, pin, InPath);
+                ret = NT_SM2_Dec(JustInBuf, JustOutBuf, (byte)iptr, pin, InPath);
                 for (i = 0; i < iptr - SM2_ADDBYTE; i++)
                 {
                     OutBuf[justdelen + i] = JustOutBuf[i];
                 }
-                if (Count != 0)
+                if (ret != 0)
                 {
                     break;
                 }
@@ -2616,7 +2614,7 @@ namespace ProverbTeleprompter
             StringBuilder tf = new StringBuilder("", OutLen);
             CopyByteToString(tf, OutBuf, OutLen);
             OutString = tf.ToString();
-            return Count;
+            return ret;
         }
 
         public Int32 YtSetPin(string old_pin, string new_pin, string InPath)
