@@ -581,7 +581,7 @@ namespace ProverbTeleprompter
         private bool GetFeature(IntPtr hDevice, byte[] array_out, Int32 out_len)
         {
             bool ok, continue_err;
-            Int32 XferCount, i;
+            Int32 i;
 
             byte[] array = new byte[512];
 
@@ -619,7 +619,7 @@ namespace ProverbTeleprompter
         private bool SetFeature(IntPtr hDevice, byte[] array_in, Int32 in_len)
         {
             bool ok, continue_err;
-            Int32 XferCount, i;
+            Int32 i;
 
             byte[] array = new byte[512];
 
@@ -727,8 +727,6 @@ namespace ProverbTeleprompter
         /// </summary>
         private Int32 NT_GetID(ref Int32 ID_1, ref Int32 ID_2, string Path)
         {
-            Int32[] buf = new Int32[8];
-
             byte[] array_in = new byte[25];
             byte[] array_out = new byte[25];
             IntPtr hUsbDevice = IntPtr.Zero;
@@ -747,16 +745,8 @@ namespace ProverbTeleprompter
                 return -93;
             }
             CloseHandle(hUsbDevice);
-            buf[0] = array_out[0];
-            buf[1] = array_out[1];
-            buf[2] = array_out[2];
-            buf[3] = array_out[3];
-            buf[4] = array_out[4];
-            buf[5] = array_out[5];
-            buf[6] = array_out[6];
-            buf[7] = array_out[7];
-            ID_1 = (((buf[3] | (buf[2] << 8)) | (buf[1] << 16)) | (buf[0] << 24));
-            ID_2 = (((buf[7] | (buf[6] << 8)) | (buf[5] << 16)) | (buf[4] << 24));
+            ID_1 = (((array_out[3] | (array_out[2] << 8)) | (array_out[1] << 16)) | (array_out[0] << 24));
+            ID_2 = (((array_out[7] | (array_out[6] << 8)) | (array_out[5] << 16)) | (array_out[4] << 24));
             return 0;
 
 
@@ -1526,16 +1516,11 @@ namespace ProverbTeleprompter
             Int32 ret;
 
             byte[] key = new byte[16];
-            byte[] password = new byte[8];
             HexStringToByteArray(Key, ref key);
             IntPtr ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
             WaitForSingleObject(ex_sim, INFINITE);
             ret = NT_SetCal_2(key, 0, Path, 8);
-            if (ret != 0)
-            {
-
-            }
-            else
+            if (ret == 0)
                 ret = NT_SetCal_2(key, 1, Path, 0);
             ReleaseSemaphore(ex_sim, 1, 0);
             CloseHandle(ex_sim);
@@ -1969,7 +1954,6 @@ namespace ProverbTeleprompter
         /// </summary>
         private Int32 NT_GetChipID(byte[] OutChipID, string Path)
         {
-            uint[] _id = new uint[8];
             Int32 i;
             byte[] array_in = new byte[25];
             byte[] array_out = new byte[25];
