@@ -94,18 +94,18 @@ namespace ProverbTeleprompter
         public static extern Int32 lstrlenA(String InString);
 
         /// <summary>
-        /// RtlMoveMemory with the string marshalled as an ANSI copy: ByteLenr bytes of that copy go
+        /// RtlMoveMemory with the string marshalled as an ANSI copy: ByteLen bytes of that copy go
         /// into pDest.
         /// </summary>
         [DllImport("kernel32.dll", CharSet = CharSet.Ansi, EntryPoint = "RtlMoveMemory")]
-        public static extern void CopyStringToByte(byte[] pDest, string pSourceg, Int32 ByteLenr);
+        public static extern void CopyStringToByte(byte[] pDest, string pSource, Int32 ByteLen);
 
         /// <summary>
         /// Copies raw bytes into the StringBuilder's native buffer, which is read back as a
         /// NUL-terminated ANSI string.
         /// </summary>
         [DllImport("kernel32.dll", CharSet = CharSet.Ansi, EntryPoint = "RtlMoveMemory")]
-        public static extern void CopyByteToString(StringBuilder pDest, byte[] pSource, Int32 ByteLenr);
+        public static extern void CopyByteToString(StringBuilder pDest, byte[] pSource, Int32 ByteLen);
 
         [StructLayout(LayoutKind.Sequential, Pack = 4)]
         unsafe struct USB_HID
@@ -666,7 +666,7 @@ namespace ProverbTeleprompter
         /// close it; every caller here closes it on each exit path. -92 covers both "not found" and
         /// "open failed".
         /// </summary>
-        private Int32 OpenMydivece(ref IntPtr hUsbDevice, string Path)
+        private Int32 OpenMyDevice(ref IntPtr hUsbDevice, string Path)
         {
             string tf;
             bool bl;
@@ -701,7 +701,7 @@ namespace ProverbTeleprompter
             IntPtr hUsbDevice = IntPtr.Zero;
 
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = GETVERSION;
             if (!SetFeature(hUsbDevice, array_in, 1))
@@ -731,7 +731,7 @@ namespace ProverbTeleprompter
             byte[] array_out = new byte[25];
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = GETID;
             if (!SetFeature(hUsbDevice, array_in, 1))
@@ -771,7 +771,7 @@ namespace ProverbTeleprompter
             AddrL = address & 0xFF;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
             array_in[1] = YTREADBUF;
             array_in[2] = (byte)AddrH;
             array_in[3] = (byte)AddrL;
@@ -819,7 +819,7 @@ namespace ProverbTeleprompter
             AddrL = address & 0xFF;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
             array_in[1] = YTWRITEBUF;
             array_in[2] = (byte)AddrH;
             array_in[3] = (byte)AddrL;
@@ -866,7 +866,7 @@ namespace ProverbTeleprompter
             byte[] array_out = new byte[25];
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = CAL_TEA;
             for (i = 2; i <= 9; i++)
@@ -902,7 +902,7 @@ namespace ProverbTeleprompter
             byte[] array_out = new byte[25];
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = SET_TEAKEY;
             array_in[2] = IsHi;
@@ -981,9 +981,9 @@ namespace ProverbTeleprompter
             // bl is the payload per exchange: FeatureReportByteLength minus 5. Anything under 100
             // falls back to PIN_LEN (16), and writes subtract the 8 password bytes that share the
             // report. Example: a 73-byte report gives 68, which is under 100, so 16, leaving 8
-            // data bytes per write. A 256-byte report gives 251, leaving 243. GetTrashBufLen opens
+            // data bytes per write. A 256-byte report gives 251, leaving 243. GetTransferBufLen opens
             // and closes the device itself, before the semaphore is taken.
-            ret = GetTrashBufLen(Path, ref bl);
+            ret = GetTransferBufLen(Path, ref bl);
             if (bl < 100) bl = PIN_LEN;
             bl -= 8;
             if (ret != 0) return ret;
@@ -1080,7 +1080,7 @@ namespace ProverbTeleprompter
             // Reads use the full bl with no 8-byte deduction, because the password travels in the
             // request and the reply carries only status plus data. Unlike the write path there is
             // no alignment stretch.
-            ret = GetTrashBufLen(Path, ref bl);
+            ret = GetTransferBufLen(Path, ref bl);
             if (bl < 100) bl = PIN_LEN;
 
             if (ret != 0) return ret;
@@ -1204,7 +1204,7 @@ namespace ProverbTeleprompter
             }
 
             IntPtr hUsbDevice = IntPtr.Zero;
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = READBYTE;
             array_in[2] = arg;
@@ -1274,7 +1274,7 @@ namespace ProverbTeleprompter
             }
 
             IntPtr hUsbDevice = IntPtr.Zero;
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = WRITEBYTE;
             array_in[2] = arg;
@@ -1364,7 +1364,7 @@ namespace ProverbTeleprompter
 
             if (address < 0) return -81;
 
-            ret = GetTrashBufLen(Path, ref bl);
+            ret = GetTransferBufLen(Path, ref bl);
             if (bl < 100) bl = PIN_LEN;
             bl -= 8;
             if (ret != 0) return ret;
@@ -1462,7 +1462,7 @@ namespace ProverbTeleprompter
 
             if (address < 0) return -81;
 
-            ret = GetTrashBufLen(Path, ref bl);
+            ret = GetTransferBufLen(Path, ref bl);
             if (bl < 100) bl = PIN_LEN;
 
             if (ret != 0) return ret;
@@ -1599,7 +1599,7 @@ namespace ProverbTeleprompter
 
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = MYRESET;
             if (!SetFeature(hUsbDevice, array_in, 2))
@@ -1638,7 +1638,7 @@ namespace ProverbTeleprompter
             byte[] array_out = new byte[25];
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = GETVEREX;
             if (!SetFeature(hUsbDevice, array_in, 1))
@@ -1761,7 +1761,7 @@ namespace ProverbTeleprompter
 
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = 0x55;
             if (IsHidOnly)
@@ -1808,7 +1808,7 @@ namespace ProverbTeleprompter
 
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = 0x56;
             if (!SetFeature(hUsbDevice, array_in, 3))
@@ -1833,7 +1833,7 @@ namespace ProverbTeleprompter
         /// Payload length per exchange is FeatureReportByteLength minus 5. Callers replace results
         /// under 100 with PIN_LEN.
         /// </summary>
-        private Int32 sub_GetTrashBufLen(IntPtr hDevice, ref Int32 out_len)
+        private Int32 sub_GetTransferBufLen(IntPtr hDevice, ref Int32 out_len)
         {
             IntPtr PreparsedData = IntPtr.Zero;
             HIDP_CAPS capabilities = new HIDP_CAPS();
@@ -1851,14 +1851,14 @@ namespace ProverbTeleprompter
             return 0;
         }
 
-        private Int32 GetTrashBufLen(string Path, ref Int32 out_len)
+        private Int32 GetTransferBufLen(string Path, ref Int32 out_len)
         {
             IntPtr hDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hDevice, Path) != 0) return -92;
-            Int32 Test = sub_GetTrashBufLen(hDevice, ref out_len);
+            if (OpenMyDevice(ref hDevice, Path) != 0) return -92;
+            Int32 ret = sub_GetTransferBufLen(hDevice, ref out_len);
             CloseHandle(hDevice);
-            return Test;
+            return ret;
         }
 
 
@@ -1868,7 +1868,7 @@ namespace ProverbTeleprompter
         /// name at 98..177, so 2 + 96 + 80 = 178 bytes are sent. The key arrays must hold 32 bytes
         /// each and the name 80. Success is 0x20.
         /// </summary>
-        private Int32 NT_Set_SM2_KeyPair(byte[] PriKey, byte[] PubKeyX, byte[] PubKeyY, byte[] sm2_UerName, string Path)
+        private Int32 NT_Set_SM2_KeyPair(byte[] PriKey, byte[] PubKeyX, byte[] PubKeyY, byte[] sm2_UserName, string Path)
         {
             byte[] array_in = new byte[256];
             byte[] array_out = new byte[25];
@@ -1876,7 +1876,7 @@ namespace ProverbTeleprompter
             Int32 i;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = SET_ECC_KEY;//0x32
             for (i = 0; i < ECC_MAXLEN; i++)
@@ -1887,7 +1887,7 @@ namespace ProverbTeleprompter
             }
             for (i = 0; i < SM2_USENAME_LEN; i++)
             {
-                array_in[2 + i + 96] = sm2_UerName[i];
+                array_in[2 + i + 96] = sm2_UserName[i];
             }
 
             if (!SetFeature(hUsbDevice, array_in, 178))
@@ -1918,7 +1918,7 @@ namespace ProverbTeleprompter
             Int32 i;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
 
             array_in[1] = GEN_KEYPAIR;//0x37
@@ -1960,7 +1960,7 @@ namespace ProverbTeleprompter
 
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = GET_CHIPID;//0x53
             if (!SetFeature(hUsbDevice, array_in, 1))
@@ -1986,14 +1986,14 @@ namespace ProverbTeleprompter
         /// Reply layout: 0x20 status, X at 1..32, Y at 33..64, user name at 65..144, with 146 bytes
         /// read.
         /// </summary>
-        private Int32 NT_Get_SM2_PubKey(byte[] KGx, byte[] KGy, byte[] sm2_UerName, string Path)
+        private Int32 NT_Get_SM2_PubKey(byte[] KGx, byte[] KGy, byte[] sm2_UserName, string Path)
         {
             byte[] array_in = new byte[256];
             byte[] array_out = new byte[256];
             Int32 i;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = GET_ECC_KEY;//0x33
             if (!SetFeature(hUsbDevice, array_in, 2))
@@ -2016,7 +2016,7 @@ namespace ProverbTeleprompter
             }
             for (i = 0; i < SM2_USENAME_LEN; i++)
             {
-                sm2_UerName[i] = array_out[i + 1 + ECC_MAXLEN * 2];
+                sm2_UserName[i] = array_out[i + 1 + ECC_MAXLEN * 2];
             }
             return 0;
         }
@@ -2035,7 +2035,7 @@ namespace ProverbTeleprompter
             Int32 i;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = SET_PIN;//0x36
             byte[] oldd = new byte[16];
@@ -2075,7 +2075,7 @@ namespace ProverbTeleprompter
             Int32 i;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = MYENC;//0x34
             array_in[2] = inlen;
@@ -2118,7 +2118,7 @@ namespace ProverbTeleprompter
             Int32 i;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = MYDEC;//0x35
             byte[] newd = new byte[16];
@@ -2165,7 +2165,7 @@ namespace ProverbTeleprompter
             Int32 i;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
 
             array_in[1] = YTSIGN;//0x51
@@ -2213,7 +2213,7 @@ namespace ProverbTeleprompter
             Int32 i;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
 
             array_in[1] = YTSIGN_2;//0x53
@@ -2250,18 +2250,18 @@ namespace ProverbTeleprompter
             return 0;
         }
         /// <summary>
-        /// Sends the 32-byte value and the 64-byte signature, 98 bytes in all. outbiao is set from
+        /// Sends the 32-byte value and the 64-byte signature, 98 bytes in all. IsVerified is set from
         /// the second reply byte before the status is checked, so it holds a value even when
         /// USBStatusFail is returned.
         /// </summary>
-        private Int32 NT_Verfiy(byte[] inbuf, byte[] InSignBuf, ref bool outbiao, string Path)
+        private Int32 NT_Verify(byte[] inbuf, byte[] InSignBuf, ref bool IsVerified, string Path)
         {
             byte[] array_in = new byte[256];
             byte[] array_out = new byte[256];
             Int32 i;
             IntPtr hUsbDevice = IntPtr.Zero;
 
-            if (OpenMydivece(ref hUsbDevice, Path) != 0) return -92;
+            if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = YTVERIFY;//0x52
             for (i = 0; i < ECC_MAXLEN; i++)
@@ -2284,7 +2284,7 @@ namespace ProverbTeleprompter
                 return -94;
             }
             CloseHandle(hUsbDevice);
-            outbiao = (array_out[1] != 0);
+            IsVerified = (array_out[1] != 0);
             if (array_out[0] != 0x20) return USBStatusFail;
             return 0;
         }
