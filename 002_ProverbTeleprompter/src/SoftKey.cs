@@ -1,9 +1,5 @@
 using System;
-using System.IO;
-using System.Collections.Generic;
 using System.Text;
-using System.Windows;
-using System.Windows.Shapes;
 using System.Runtime.InteropServices;
 
 namespace ProverbTeleprompter
