@@ -333,9 +333,9 @@ namespace ProverbTeleprompter
             n = 0;
             for (i = 0; i <= 3; i++)
             {
-                y = (uint)inb[i];
+                y = inb[i];
                 m = (y << (i * 8)) | m;
-                y = (uint)inb[i + 4];
+                y = inb[i + 4];
                 n = (y << (i * 8)) | n;
             }
             Int32 number = 32;
@@ -389,9 +389,9 @@ namespace ProverbTeleprompter
             n = 0;
             for (i = 0; i <= 3; i++)
             {
-                y = (uint)inb[i];
+                y = inb[i];
                 m = (y << (i * 8)) | m;
-                y = (uint)inb[i + 4];
+                y = inb[i + 4];
                 n = (y << (i * 8)) | n;
             }
             Int32 number = 32;
@@ -462,7 +462,7 @@ namespace ProverbTeleprompter
             {
                 string s;
                 s = InString.Substring(i - 1, 2);
-                Src[j] = Convert.ToByte((int)HexToInt(s));
+                Src[j] = Convert.ToByte(HexToInt(s));
                 j = j + 1;
             }
             Src.CopyTo(Dest, 0);
@@ -538,7 +538,7 @@ namespace ProverbTeleprompter
                     // Opened with shared read/write so it can coexist with other open handles to
                     // the same device. This handle only reads attributes and is closed before
                     // moving on.
-                    hDev = CreateFile(OutPath, (uint)(GENERIC_READ | GENERIC_WRITE), FILE_SHARE_READ | FILE_SHARE_WRITE, 0, OPEN_EXISTING, 0, 0);
+                    hDev = CreateFile(OutPath, GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, 0, OPEN_EXISTING, 0, 0);
                     if (hDev != (IntPtr)INVALID_HANDLE_VALUE)
                     {
                         if (HidD_GetAttributes(hDev, ref attrib))
@@ -594,7 +594,7 @@ namespace ProverbTeleprompter
                 return false;
             }
             continue_err = true;
-            array[0] = (byte)0x01;
+            array[0] = 0x01;
             ok = HidD_GetFeature(hDevice, array, capabilities.FeatureReportByteLength);
             if (ok)
                 for (i = 0; i < out_len; i++)
@@ -630,7 +630,7 @@ namespace ProverbTeleprompter
                 return false;
             }
             continue_err = true;
-            array[0] = (byte)0x02;
+            array[0] = 0x02;
             for (i = 0; i < in_len; i++)
             {
                 array[i + 1] = array_in[i + 1];
@@ -675,13 +675,13 @@ namespace ProverbTeleprompter
                 bl = isfindmydevice(0, ref count, ref tf);
                 if (bl == false)
                     return -92;
-                hUsbDevice = CreateFile(tf, (uint)(GENERIC_READ | GENERIC_WRITE), FILE_SHARE_READ | FILE_SHARE_WRITE, 0, OPEN_EXISTING, FILE_ATTRIBUTE_NORMAL, 0);
+                hUsbDevice = CreateFile(tf, GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, 0, OPEN_EXISTING, FILE_ATTRIBUTE_NORMAL, 0);
                 if (hUsbDevice == (IntPtr)INVALID_HANDLE_VALUE)
                     return -92;
             }
             else
             {
-                hUsbDevice = CreateFile(Path, (uint)(GENERIC_READ | GENERIC_WRITE), FILE_SHARE_READ | FILE_SHARE_WRITE, 0, OPEN_EXISTING, FILE_ATTRIBUTE_NORMAL, 0);
+                hUsbDevice = CreateFile(Path, GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, 0, OPEN_EXISTING, FILE_ATTRIBUTE_NORMAL, 0);
                 if (hUsbDevice == (IntPtr)INVALID_HANDLE_VALUE)
                     return -92;
             }
@@ -1275,7 +1275,7 @@ namespace ProverbTeleprompter
             array_in[1] = WRITEBYTE;
             array_in[2] = arg;
             array_in[3] = (byte)address;
-            array_in[4] = (byte)indata;
+            array_in[4] = indata;
             for (i = 0; i <= 7; i++)
             {
                 array_in[5 + i] = password[i];
