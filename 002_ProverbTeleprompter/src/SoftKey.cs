@@ -758,9 +758,9 @@ namespace ProverbTeleprompter
             // Accepted: address 0..495, nlen at most 255, and address + nlen at most 495. Each
             // bound has its own code (-81, -87, -88). The data lands in OutData starting at index
             // pos.
-            if ((address > 495) || (address < 0)) return -81;
+            if ((address > MAX_LEN) || (address < 0)) return -81;
             if (nlen > 255) return -87;
-            if ((nlen + address) > 495) return -88;
+            if ((nlen + address) > MAX_LEN) return -88;
             // The high part is sent doubled. Address 300 gives AddrH = 1 * 2 = 2 and AddrL = 44,
             // and for the accepted range 0..495 AddrH is only ever 0 or 2.
             AddrH = (address >> 8) * 2;
@@ -970,7 +970,7 @@ namespace ProverbTeleprompter
 
             // The check uses the last address written. Address 490 with nlen 6 ends at 495 and
             // passes; nlen 7 fails with -81.
-            if ((address + nlen - 1) > 495) return -81;
+            if ((address + nlen - 1) > MAX_LEN) return -81;
             if ((address < 0)) return -81;
 
 
@@ -1070,7 +1070,7 @@ namespace ProverbTeleprompter
             Int32 j;
             Int32 bl = 0;
 
-            if ((address + nlen - 1) > 495) return -81;
+            if ((address + nlen - 1) > MAX_LEN) return -81;
             if ((address < 0)) return -81;
 
             // Reads use the full bl with no 8-byte deduction, because the password travels in the
@@ -1166,7 +1166,7 @@ namespace ProverbTeleprompter
             Int32 ret;
             byte[] password = new byte[8];
             IntPtr ex_sim;
-            if ((address > 495) || (address < 0)) return -81;
+            if ((address > MAX_LEN) || (address < 0)) return -81;
 
 
 
@@ -1187,12 +1187,12 @@ namespace ProverbTeleprompter
             byte[] array_in = new byte[25];
             byte[] array_out = new byte[25];
 
-            if ((address > 495) || (address < 0)) return -81;
+            if ((address > MAX_LEN) || (address < 0)) return -81;
 
             // Byte addresses above 255 are sent as an offset within a second bank. Address 300
-            // goes out as 0xA0 with offset 44, while lower addresses use 0x80, the value of
-            // MAX_ENCLEN. The offset is placed in both index 3 and index 4.
-            byte arg = MAX_ENCLEN;
+            // goes out as 0xA0 with offset 44, while lower addresses use 0x80. The offset is
+            // placed in both index 3 and index 4.
+            byte arg = 0x80;
             if (address > 255)
             {
                 arg = 0xA0;
@@ -1238,7 +1238,7 @@ namespace ProverbTeleprompter
             Int32 ret;
             byte[] password = new byte[8];
             IntPtr ex_sim;
-            if ((address > 495) || (address < 0)) return -81;
+            if ((address > MAX_LEN) || (address < 0)) return -81;
 
 
             myconvert(HKey, LKey, password);
@@ -1370,7 +1370,7 @@ namespace ProverbTeleprompter
             // lstrlenA counts bytes, so a multi-byte character takes more than one address.
             Int32 nlen = lstrlenA(InString);
             Int32 st = address + nlen;
-            if (st > 495) return -47;
+            if (st > MAX_LEN) return -47;
             Byte[] str = new byte[nlen];
             CopyStringToByte(str, InString, nlen);
 
@@ -1464,7 +1464,7 @@ namespace ProverbTeleprompter
             if (ret != 0) return ret;
 
             int st = address + nlen;
-            if (st > 495) return -47;
+            if (st > MAX_LEN) return -47;
 
             ex_sim = CreateSemaphore(0, 1, 1, "ex_sim");
 
@@ -2034,10 +2034,10 @@ namespace ProverbTeleprompter
             if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = SET_PIN;//0x36
-            byte[] oldd = new byte[16];
+            byte[] oldd = new byte[PIN_LEN];
             CopyStringToByte(oldd, old_pin, Math.Min(lstrlenA(old_pin), PIN_LEN));
 
-            byte[] newd = new byte[16];
+            byte[] newd = new byte[PIN_LEN];
             CopyStringToByte(newd, new_pin, Math.Min(lstrlenA(new_pin), PIN_LEN));
             for (i = 0; i < PIN_LEN; i++)
             {
@@ -2117,7 +2117,7 @@ namespace ProverbTeleprompter
             if (OpenMyDevice(ref hUsbDevice, Path) != 0) return -92;
 
             array_in[1] = MYDEC;//0x35
-            byte[] newd = new byte[16];
+            byte[] newd = new byte[PIN_LEN];
             CopyStringToByte(newd, pin, Math.Min(lstrlenA(pin), PIN_LEN));
             for (i = 0; i < PIN_LEN; i++)
             {
@@ -2166,7 +2166,7 @@ namespace ProverbTeleprompter
 
             array_in[1] = YTSIGN;//0x51
 
-            byte[] newd = new byte[16];
+            byte[] newd = new byte[PIN_LEN];
             CopyStringToByte(newd, pin, Math.Min(lstrlenA(pin), PIN_LEN));
             for (i = 0; i < PIN_LEN; i++)
             {
@@ -2214,7 +2214,7 @@ namespace ProverbTeleprompter
 
             array_in[1] = YTSIGN_2;//0x53
 
-            byte[] newd = new byte[16];
+            byte[] newd = new byte[PIN_LEN];
             CopyStringToByte(newd, pin, Math.Min(lstrlenA(pin), PIN_LEN));
             for (i = 0; i < PIN_LEN; i++)
             {
