@@ -280,7 +280,6 @@ namespace ProverbTeleprompter
         {
             int Inlen = InString.Length;
             int outlen;
-            if (Inlen < 16) outlen = 16;
             outlen = Inlen / 2;
             b = new byte[outlen];
             Int32 i;
@@ -453,7 +452,6 @@ namespace ProverbTeleprompter
             Int32 i, j;
             Int32 Srclen = InString.Length;
             Int32 len;
-            if (Srclen < 16) len = 16;
             len = Srclen / 2;
             Src = new byte[len];
             Dest = new byte[len];
@@ -576,7 +574,7 @@ namespace ProverbTeleprompter
         /// </summary>
         private bool GetFeature(IntPtr hDevice, byte[] array_out, Int32 out_len)
         {
-            bool ok, continue_err;
+            bool ok;
             Int32 i;
 
             byte[] array = new byte[512];
@@ -593,7 +591,6 @@ namespace ProverbTeleprompter
                 HidD_FreePreparsedData(PreparsedData);
                 return false;
             }
-            continue_err = true;
             array[0] = 0x01;
             ok = HidD_GetFeature(hDevice, array, capabilities.FeatureReportByteLength);
             if (ok)
@@ -602,9 +599,8 @@ namespace ProverbTeleprompter
                     array_out[i] = array[i];
                 }
 
-            continue_err &= ok;
             HidD_FreePreparsedData(PreparsedData);
-            return continue_err;
+            return ok;
 
         }
         /// <summary>
@@ -614,7 +610,7 @@ namespace ProverbTeleprompter
         /// </summary>
         private bool SetFeature(IntPtr hDevice, byte[] array_in, Int32 in_len)
         {
-            bool ok, continue_err;
+            bool ok;
             Int32 i;
 
             byte[] array = new byte[512];
@@ -629,16 +625,14 @@ namespace ProverbTeleprompter
                 HidD_FreePreparsedData(PreparsedData);
                 return false;
             }
-            continue_err = true;
             array[0] = 0x02;
             for (i = 0; i < in_len; i++)
             {
                 array[i + 1] = array_in[i + 1];
             }
             ok = HidD_SetFeature(hDevice, array, capabilities.FeatureReportByteLength);
-            continue_err &= ok;
             HidD_FreePreparsedData(PreparsedData);
-            return continue_err;
+            return ok;
 
         }
 
